@@ -315,11 +315,11 @@ Public Class MCListBox
         ' every call, even when the index does not change.
         Dim prevItem As Integer = 0
         If _selIndex <> -1 Then prevItem = _selIndex
-        If Width > 0 And Height > 0 Then Draw1Item(prevItem, False)
+        If Width > _BorderWidth * 2 And Height > 0 Then Draw1Item(prevItem, False)
         _selIndex = val
         ' Items.StartAt follows the selection.
         Items.StartAt = _selIndex
-        If Width > 0 And Height > 0 Then Draw1Item(prevItem, False)
+        If Width > _BorderWidth * 2 And Height > 0 Then Draw1Item(prevItem, False)
         Dim ls As New EventArgs
         RaiseEvent SelectedIndexChanged(Me, ls)
         RaiseEvent SelectedValueChanged(Me, ls)
