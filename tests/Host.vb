@@ -3,14 +3,14 @@
 ''' </summary>
 Public Module Host
 
-    Public Function Show(ByVal texts() As String, Optional ByVal height As Integer = 100) As Control.MCListBox
+    Public Function Show(ByVal texts() As String) As Control.MCListBox
         Dim frm As New Form
         frm.StartPosition = FormStartPosition.Manual
         frm.Location = New Point(0, 0)
         frm.ClientSize = New Size(300, 300)
         Dim lb As New Control.MCListBox
         lb.Location = New Point(10, 10)
-        lb.Size = New Size(200, height)
+        lb.Size = New Size(200, 100)
         lb.Columns = 3
         For Each t As String In texts
             Dim o As New Control.MCListBoxItem
