@@ -100,6 +100,17 @@ Public Class ListTests
         lb.FindForm.Dispose()
     End Sub
 
+    <Fact()> Public Sub AFullRepaintShowsTheScrolledRowsFromTheTop()
+        Dim lb = Show(Enumerable.Range(0, 40).Select(Function(i) CStr(i)).ToArray())
+        lb.DrawMode = DrawMode.OwnerDrawFixed
+        AddHandler lb.DrawItem, Sub(s, e) e.Graphics.FillRectangle(New SolidBrush(Color.FromArgb(e.Index + 100, 0, 0)), e.Bounds)
+        Key(lb, Keys.End)
+        Dim bmp As New Bitmap(lb.Width, lb.Height)
+        Raise(lb, "OnPaint", New PaintEventArgs(Graphics.FromImage(bmp), lb.ClientRectangle))
+        Assert.Equal(lb._SValue + 100, CInt(bmp.GetPixel(10, 5).R))
+        lb.FindForm.Dispose()
+    End Sub
+
     <Fact()> Public Sub OwnerDrawHandsRowsAndHeightsToTheHost()
         Dim lb = Show({"A", "B", "C"})
         Dim drawn As New List(Of Integer)

@@ -519,10 +519,10 @@ Public Class MCListBox
             ' scroll routines patch and copy from.
             drawnItems = bmp
             If _scrollVisible Then
-                g.DrawImage(bmp, _BorderWidth, _BorderWidth, New Rectangle(0, minDispItem * ItemHeight, Width - _BorderWidth * 2 - 21 * dpiXRatio, Height - _BorderWidth * 2), GraphicsUnit.Pixel)
+                g.DrawImage(bmp, _BorderWidth, _BorderWidth, New Rectangle(0, 0, Width - _BorderWidth * 2 - 21 * dpiXRatio, Height - _BorderWidth * 2), GraphicsUnit.Pixel)
                 Exit Sub
             End If
-            g.DrawImage(bmp, _BorderWidth, _BorderWidth, New Rectangle(0, minDispItem * ItemHeight, Width - _BorderWidth * 2, Height - _BorderWidth * 2), GraphicsUnit.Pixel)
+            g.DrawImage(bmp, _BorderWidth, _BorderWidth, New Rectangle(0, 0, Width - _BorderWidth * 2, Height - _BorderWidth * 2), GraphicsUnit.Pixel)
         Catch ex As Exception
             MsgBox("DispItems")
         End Try
