@@ -9,6 +9,12 @@ Public Class ListTests
     Private Shared Sub Key(ByVal lb As Control.MCListBox, ByVal k As Keys)
         Raise(lb, "ProcessCmdKey", New Message, k)
     End Sub
+    Private Shared Sub Pump(ByVal ms As Integer)
+        Dim until As Date = Now.AddMilliseconds(ms)
+        While Now < until
+            Application.DoEvents()
+        End While
+    End Sub
 
     <Fact()> Public Sub ClickSelectsTheRowUnderThePointer()
         Dim lb = Show({"A", "B", "C"})
@@ -77,17 +83,21 @@ Public Class ListTests
     <Fact()> Public Sub ArrowAndTrackScrollTheList()
         Dim lb = Show(Enumerable.Range(0, 40).Select(Function(i) CStr(i)).ToArray())
         Dim rows As Integer = (lb.Height - 4) \ lb.ItemHeight
+        Dim threads As New HashSet(Of Integer)
+        lb.DrawMode = DrawMode.OwnerDrawFixed
+        AddHandler lb.DrawItem, Sub() threads.Add(Threading.Thread.CurrentThread.ManagedThreadId)
         PointAt(lb, lb.Width - 10, lb.Height - 10, "OnMouseDown")
-        Threading.Thread.Sleep(500)
+        Pump(500)
         PointAt(lb, lb.Width - 10, lb.Height - 10, "OnMouseUp")
-        Threading.Thread.Sleep(200)
+        Pump(200)
         Dim afterArrow As Integer = lb._SValue
         Assert.InRange(afterArrow, 1, rows)
         PointAt(lb, lb.Width - 10, lb.Height - 25, "OnMouseDown")
-        Threading.Thread.Sleep(200)
+        Pump(200)
         PointAt(lb, lb.Width - 10, lb.Height - 25, "OnMouseUp")
-        Threading.Thread.Sleep(200)
+        Pump(200)
         Assert.True(lb._SValue >= afterArrow + rows - 1)
+        Assert.Equal({Threading.Thread.CurrentThread.ManagedThreadId}, threads)
         lb.FindForm.Dispose()
     End Sub
 

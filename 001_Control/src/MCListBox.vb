@@ -1311,44 +1311,51 @@ Public Class MCListBox
         Dim delay As Integer = 75
         JumpScroll = False
         While DownPress Or UpPress
-            loc = PointToClient(System.Windows.Forms.Cursor.Position)
-            ' Scrolling happens only while the pointer is still over the pressed arrow. Moving
-            ' off pauses it without ending the press.
-            If DownPress And sProps.InDown(loc) Then
-                _SValue += 1
-                doScroll = True
-                If _SValue > _SMax Then
-                    _SValue = _SMax
-                    doScroll = False
-                End If
-                minDispItem = _SValue
-                direction = 1
-            ElseIf UpPress And sProps.InUp(loc) Then
-                _SValue -= 1
-                doScroll = True
-                If _SValue < 0 Then
-                    _SValue = 0
-                    doScroll = False
-                End If
-                minDispItem = _SValue
-                direction = -1
-            Else
-                doScroll = False
-            End If
-            DrawThumb(CreateGraphics())
-            ' The first step of a held arrow is animated by ScrollItems, and later steps shift
-            ' whole rows at once. The loop polls every 75 ms until MsUp clears the press
-            ' flags.
-            If JumpScroll And doScroll Then
-                If direction = 1 Then
-                    AddItem(MaxDispItem(), direction)
+            ' Each step runs on the UI thread, which owns the control, its bitmaps and the
+            ' scroll state; this thread only paces the steps. The press is read here, so a
+            ' quick click still scrolls once after MsUp has run.
+            Dim downPressed As Boolean = DownPress
+            Dim upPressed As Boolean = UpPress
+            Invoke(Sub()
+                loc = PointToClient(System.Windows.Forms.Cursor.Position)
+                ' Scrolling happens only while the pointer is still over the pressed arrow. Moving
+                ' off pauses it without ending the press.
+                If downPressed And sProps.InDown(loc) Then
+                    _SValue += 1
+                    doScroll = True
+                    If _SValue > _SMax Then
+                        _SValue = _SMax
+                        doScroll = False
+                    End If
+                    minDispItem = _SValue
+                    direction = 1
+                ElseIf upPressed And sProps.InUp(loc) Then
+                    _SValue -= 1
+                    doScroll = True
+                    If _SValue < 0 Then
+                        _SValue = 0
+                        doScroll = False
+                    End If
+                    minDispItem = _SValue
+                    direction = -1
                 Else
-                    AddItem(minDispItem, direction)
+                    doScroll = False
                 End If
-            ElseIf doScroll Then
-                ScrollItems(20, direction)
-            End If
-            doScroll = False
+                DrawThumb(CreateGraphics())
+                ' The first step of a held arrow is animated by ScrollItems, and later steps shift
+                ' whole rows at once. The loop polls every 75 ms until MsUp clears the press
+                ' flags.
+                If JumpScroll And doScroll Then
+                    If direction = 1 Then
+                        AddItem(MaxDispItem(), direction)
+                    Else
+                        AddItem(minDispItem, direction)
+                    End If
+                ElseIf doScroll Then
+                    ScrollItems(20, direction)
+                End If
+                doScroll = False
+            End Sub)
             System.Threading.Thread.Sleep(delay)
         End While
     End Sub
@@ -1401,32 +1408,37 @@ Public Class MCListBox
         ' This loop has no sleep; it repeats page jumps as fast as ScrollJump's animation
         ' allows while the background stays pressed.
         While BackAPress Or BackBPress
-            Dim loc As Point = PointToClient(System.Windows.Forms.Cursor.Position)
-            If BackAPress And sProps.InBackA(loc) Then
-                doScroll = True
-                If minDispItem = 0 Then
-                    doScroll = False
-                ElseIf minDispItem - (NumDispItems() - 1) < 0 Then
-                    minDispItem = 0
+            ' As in Scroller, each step runs on the UI thread with the press read here.
+            Dim backAPressed As Boolean = BackAPress
+            Dim backBPressed As Boolean = BackBPress
+            Invoke(Sub()
+                Dim loc As Point = PointToClient(System.Windows.Forms.Cursor.Position)
+                If backAPressed And sProps.InBackA(loc) Then
+                    doScroll = True
+                    If minDispItem = 0 Then
+                        doScroll = False
+                    ElseIf minDispItem - (NumDispItems() - 1) < 0 Then
+                        minDispItem = 0
+                    Else
+                        minDispItem -= NumDispItems() - 1
+                    End If
+                    direction = -1
+                ElseIf backBPressed And sProps.InBackB(loc) Then
+                    doScroll = True
+                    If minDispItem = _SMax Then
+                        doScroll = False
+                    ElseIf minDispItem + (NumDispItems() - 1) > _SMax Then
+                        minDispItem = _SMax
+                    Else
+                        minDispItem += NumDispItems() - 1
+                    End If
+                    direction = 1
                 Else
-                    minDispItem -= NumDispItems() - 1
-                End If
-                direction = -1
-            ElseIf BackBPress And sProps.InBackB(loc) Then
-                doScroll = True
-                If minDispItem = _SMax Then
                     doScroll = False
-                ElseIf minDispItem + (NumDispItems() - 1) > _SMax Then
-                    minDispItem = _SMax
-                Else
-                    minDispItem += NumDispItems() - 1
                 End If
-                direction = 1
-            Else
+                If doScroll Then ScrollJump(direction)
                 doScroll = False
-            End If
-            If doScroll Then ScrollJump(direction)
-            doScroll = False
+            End Sub)
         End While
     End Sub
     Private Sub ScrollJump(ByVal direction As Integer)
