@@ -6,9 +6,9 @@ Public Class ListTests
         Cursor.Position = lb.PointToScreen(New Point(x, y))
         Raise(lb, handler, New MouseEventArgs(MouseButtons.Left, 1, x, y, 0))
     End Sub
-    Private Shared Sub Key(ByVal lb As Control.MCListBox, ByVal k As Keys)
-        Raise(lb, "ProcessCmdKey", New Message, k)
-    End Sub
+    Private Shared Function Key(ByVal lb As Control.MCListBox, ByVal k As Keys) As Boolean
+        Return Raise(lb, "ProcessCmdKey", New Message, k)
+    End Function
     Private Shared Sub Pump(ByVal ms As Integer)
         Dim until As Date = Now.AddMilliseconds(ms)
         While Now < until
@@ -47,6 +47,10 @@ Public Class ListTests
         Assert.Equal(DrawItemState.Selected Or DrawItemState.Focus, drawn.Last.State)
         Raise(lb, "OnLostFocus", EventArgs.Empty)
         Assert.Equal(DrawItemState.Selected, drawn.Last.State)
+        lb.Items.Clear()
+        drawn.Clear()
+        lb.SelectedIndex = -1
+        Assert.Empty(drawn)
         lb.FindForm.Dispose()
     End Sub
 
@@ -66,6 +70,10 @@ Public Class ListTests
         Key(lb, Keys.Home)
         Assert.Equal(0, lb.SelectedIndex)
         Assert.Equal(0, lb._SValue)
+        Dim saved As Boolean = False
+        lb.FindForm.Menu = New MainMenu({New MenuItem("Save", Sub() saved = True, Shortcut.CtrlS)})
+        Assert.True(Key(lb, Keys.Control Or Keys.S))
+        Assert.True(saved)
         lb.FindForm.Dispose()
     End Sub
 
@@ -101,12 +109,37 @@ Public Class ListTests
         lb.FindForm.Dispose()
     End Sub
 
+    <Fact()> Public Sub PagingUpByLessThanAPageDrawsOnlyRowsThatExist()
+        Dim lb = Show({"A"})
+        Dim rows As Integer = (lb.Height - 4) \ lb.ItemHeight
+        lb.Items.Clear()
+        For i As Integer = 0 To rows + 1
+            lb.Items.Add(New Control.MCListBoxItem)
+        Next
+        Dim drawn As New List(Of Integer)
+        lb.DrawMode = DrawMode.OwnerDrawFixed
+        AddHandler lb.DrawItem, Sub(s, e) drawn.Add(e.Index)
+        Pump(100)
+        Key(lb, Keys.End)
+        PointAt(lb, lb.Width - 10, 22, "OnMouseDown")
+        Pump(200)
+        PointAt(lb, lb.Width - 10, 22, "OnMouseUp")
+        Pump(100)
+        Assert.Equal(0, lb._SValue)
+        Assert.InRange(drawn.Max, 0, rows + 1)
+        lb.FindForm.Dispose()
+    End Sub
+
     <Fact()> Public Sub DraggingTheThumbScrollsTheList()
         Dim lb = Show(Enumerable.Range(0, 40).Select(Function(i) CStr(i)).ToArray())
         PointAt(lb, lb.Width - 10, 22, "OnMouseDown")
         PointAt(lb, lb.Width - 10, 52, "OnMouseMove")
         PointAt(lb, lb.Width - 10, 52, "OnMouseUp")
         Assert.InRange(lb._SValue, 10, 25)
+        PointAt(lb, lb.Width - 10, 52, "OnMouseDown")
+        PointAt(lb, lb.Width - 10, 22, "OnMouseMove")
+        PointAt(lb, lb.Width - 10, 22, "OnMouseUp")
+        Assert.Equal(0, lb._SValue)
         lb.FindForm.Dispose()
     End Sub
 

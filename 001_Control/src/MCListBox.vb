@@ -311,15 +311,16 @@ Public Class MCListBox
 #Region "Hidden Properites"
 
     Private Sub SelChange(ByVal val As Integer)
-        ' With no previous selection, row 0 is redrawn in its place. Both events are raised on
-        ' every call, even when the index does not change.
+        ' With no previous selection, row 0 is redrawn in its place; a row the list no longer
+        ' holds is not drawn. Both events are raised on every call, even when the index does
+        ' not change.
         Dim prevItem As Integer = 0
         If _selIndex <> -1 Then prevItem = _selIndex
-        If Width > _BorderWidth * 2 And Height > 0 Then Draw1Item(prevItem, False)
+        If Width > _BorderWidth * 2 And Height > 0 And prevItem < Items.Count Then Draw1Item(prevItem, False)
         _selIndex = val
         ' Items.StartAt follows the selection.
         Items.StartAt = _selIndex
-        If Width > _BorderWidth * 2 And Height > 0 Then Draw1Item(prevItem, False)
+        If Width > _BorderWidth * 2 And Height > 0 And prevItem < Items.Count Then Draw1Item(prevItem, False)
         Dim ls As New EventArgs
         RaiseEvent SelectedIndexChanged(Me, ls)
         RaiseEvent SelectedValueChanged(Me, ls)
@@ -1128,7 +1129,8 @@ Public Class MCListBox
     Protected Overrides Function ProcessCmdKey(ByRef msg As Message, ByVal keyData As Keys) As Boolean
         Dim idx As Integer = _selIndex
         ' Navigation keys are taken here, before KeyDown. Right and Left act like Down and Up.
-        ' Any other key returns False and reaches KyDown.
+        ' Any other key goes to the base method, so the form's shortcut keys still work, and
+        ' unless one is taken there it reaches KyDown.
         Select Case keyData
             Case Keys.Right, Keys.Down
                 ' With nothing selected (-1), Down selects item 0. On an empty list the index
@@ -1164,6 +1166,8 @@ Public Class MCListBox
                 idx = Items.Count - 1
                 ScrollToAndSelect(idx)
                 ProcessCmdKey = True
+            Case Else
+                ProcessCmdKey = MyBase.ProcessCmdKey(msg, keyData)
         End Select
     End Function
     Private Sub ScollOver(ByVal sender As Object, ByVal e As MouseEventArgs) Handles MyBase.MouseMove
@@ -1446,23 +1450,25 @@ Public Class MCListBox
         Dim gScreen As Graphics
         Dim lHeight As Integer
         Dim delay As Integer = 0
+        ' minDispItem has already moved by up to a page, clamped at either end, while _SValue
+        ' still holds the old top row.
+        Dim rows As Integer = Math.Abs(minDispItem - _SValue)
         gScreen = CreateGraphics()
         Dim mArgs As MeasureItemEventArgs
         If direction = 1 Then
-            ' minDispItem has already moved down one page, so the range starts at the old top
-            ' row. For example, with 6 visible rows and an item height of 16, the window
-            ' slides 80 pixels, one pixel per step, with no delay.
-            bmp = DrawRange(minDispItem - (NumDispItems() - 1), MaxDispItem())
+            ' The range starts at the old top row. For example, a jump of 5 rows with an item
+            ' height of 16 slides the window 80 pixels, one pixel per step, with no delay.
+            bmp = DrawRange(minDispItem - rows, MaxDispItem())
             curItemTop = 0
             mArgs = New MeasureItemEventArgs(Graphics.FromImage(bmp), MaxDispItem() + 1)
             MeasItem(mArgs)
-            toTop = mArgs.ItemHeight * NumDispItems() - mArgs.ItemHeight
+            toTop = mArgs.ItemHeight * rows
             lHeight = mArgs.ItemHeight
         Else
-            bmp = DrawRange(minDispItem, MaxDispItem() + (NumDispItems() - 1))
+            bmp = DrawRange(minDispItem, MaxDispItem() + rows)
             mArgs = New MeasureItemEventArgs(Graphics.FromImage(bmp), MaxDispItem() + 1)
             MeasItem(mArgs)
-            curItemTop = mArgs.ItemHeight * NumDispItems()
+            curItemTop = mArgs.ItemHeight * rows
             lHeight = mArgs.ItemHeight
             toTop = 0
         End If
@@ -1541,7 +1547,11 @@ Public Class MCListBox
         ThumbSpeed = 20
         _BackA_State = ButtonState.Normal
         _BackB_State = ButtonState.Normal
-        If _scrollVisible Then DrawThumb(CreateGraphics())
+        ' The arrows and thumb leave the pressed state too, so the next press sets its flag.
+        _UP_State = ButtonState.Normal
+        _Down_State = ButtonState.Normal
+        _Thumb_State = ButtonState.Normal
+        If _scrollVisible Then DrawScrollBar(CreateGraphics())
     End Sub
     ''' <summary>
     ''' Redraws the selected row, or row 0, with focus. An empty list redraws index -1.
