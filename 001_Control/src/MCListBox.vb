@@ -513,11 +513,14 @@ Public Class MCListBox
                     If idx = _selIndex Then state = DrawItemState.Selected
                     dArgs = New DrawItemEventArgs(Graphics.FromImage(bmp), Font, rect, idx, state, ForeColor, BackColor)
                     DrawsItem(dArgs)
+                    mArgs.Graphics.Dispose()
+                    dArgs.Graphics.Dispose()
                     lTop += mArgs.ItemHeight
                 Next
             End If
             ' drawnItems is the back buffer of visible rows that single-item redraws and
             ' scroll routines patch and copy from.
+            If drawnItems IsNot Nothing Then drawnItems.Dispose()
             drawnItems = bmp
             If _scrollVisible Then
                 g.DrawImage(bmp, _BorderWidth, _BorderWidth, New Rectangle(0, 0, Width - _BorderWidth * 2 - 21 * dpiXRatio, Height - _BorderWidth * 2), GraphicsUnit.Pixel)
@@ -675,10 +678,9 @@ Public Class MCListBox
         _hasFocus = True
         If loc.X >= lLeft And loc.X <= lLeft + lWidth And loc.Y >= lTop And loc.Y <= lTop + lHeight Then
             Dim rIdx As Integer
-            ' Converts a client Y to an item index. The fixed 2 matches the Fixed3D border.
-            ' For example, y = 20 with an item height of 16 and minDispItem 0 gives ceil(18 /
-            ' 16) - 1 = 1.
-            rIdx = Math.Ceiling((loc.Y - 2) / ItemHeight) + minDispItem - 1
+            ' Converts a client Y to an item index below the border. For example, y = 20 with
+            ' a Fixed3D border, an item height of 16 and minDispItem 0 gives floor(18 / 16) = 1.
+            rIdx = Math.Floor((loc.Y - _BorderWidth) / ItemHeight) + minDispItem
             If rIdx <= _items.Count - 1 Then
                 SelChange(rIdx)
                 Draw1Item(rIdx, True)
@@ -1232,9 +1234,11 @@ Public Class MCListBox
             _Down_State = ButtonState.Normal
             _Thumb_State = ButtonState.Normal
         End If
-        If redrawUp Then DrawUpArrow(CreateGraphics())
-        If redrawDown Then DrawDownArrow(CreateGraphics())
-        If redrawThumb Then DrawThumb(CreateGraphics())
+        Dim g As Graphics = CreateGraphics()
+        If redrawUp Then DrawUpArrow(g)
+        If redrawDown Then DrawDownArrow(g)
+        If redrawThumb Then DrawThumb(g)
+        g.Dispose()
     End Sub
     Private Sub ScrollOut(ByVal sender As Object, ByVal e As EventArgs) Handles MyBase.MouseLeave
         If Not _scrollVisible Then Exit Sub
