@@ -48,9 +48,11 @@ Public Class ListTests
         Raise(lb, "OnLostFocus", EventArgs.Empty)
         Assert.Equal(DrawItemState.Selected, drawn.Last.State)
         lb.Items.Clear()
+        lb.Items.Add(New Control.MCListBoxItem)
         drawn.Clear()
+        Raise(lb, "OnGotFocus", EventArgs.Empty)
         lb.SelectedIndex = -1
-        Assert.Empty(drawn)
+        Assert.Equal({-1}, drawn.Select(Function(d) d.Index))
         lb.FindForm.Dispose()
     End Sub
 

@@ -1558,14 +1558,15 @@ Public Class MCListBox
         If _scrollVisible Then DrawScrollBar(CreateGraphics())
     End Sub
     ''' <summary>
-    ''' Redraws the selected row, or row 0, with focus. An empty list redraws index -1.
+    ''' Redraws the selected row, or row 0, with focus. A row the list does not hold, as in an
+    ''' empty list, redraws index -1.
     ''' </summary>
     Private Sub RecFocus(ByVal sender As Object, ByVal e As EventArgs) Handles MyBase.GotFocus
         Try
             _hasFocus = True
             Dim idx As Integer = 0
             If _selIndex <> -1 Then idx = _selIndex
-            If Items.Count > 0 Then
+            If idx < Items.Count Then
                 Draw1Item(idx, True)
             Else
                 Draw1Item(-1, True)
@@ -1579,7 +1580,7 @@ Public Class MCListBox
             _hasFocus = False
             Dim idx As Integer = 0
             If _selIndex <> -1 Then idx = _selIndex
-            If Items.Count > 0 Then
+            If idx < Items.Count Then
                 Draw1Item(idx, False)
             Else
                 Draw1Item(-1, True)
