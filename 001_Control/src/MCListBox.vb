@@ -881,7 +881,7 @@ Public Class MCListBox
         Dim state As DrawItemState
         Dim dArgs As DrawItemEventArgs
         Dim mArgs As MeasureItemEventArgs
-        If Items.MyCount() = 0 Then
+        If Items.Count = 0 Then
             gr = Graphics.FromImage(bmp)
             gr.FillRectangle(New SolidBrush(BackColor), New RectangleF(0, 0, bmp.Width, bmp.Height))
             gr.DrawString(Name, Font, New SolidBrush(ForeColor), lLeft, lTop)

@@ -35,9 +35,6 @@ Public Class MCListBoxCollection
     Public Function Add(ByVal item As MCListBoxItem) As Integer
         Return List.Add(item)
     End Function
-    Public Function MyCount() As Integer
-        Return Count
-    End Function
     ''' <summary>
     ''' Index of the first item after StartAt whose text begins with text, ignoring case. The
     ''' search wraps to the top and ends back at StartAt; -1 when nothing matches.
