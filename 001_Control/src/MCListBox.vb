@@ -1172,7 +1172,7 @@ Public Class MCListBox
                 ProcessCmdKey = MyBase.ProcessCmdKey(msg, keyData)
         End Select
     End Function
-    Private Sub ScollOver(ByVal sender As Object, ByVal e As MouseEventArgs) Handles MyBase.MouseMove
+    Private Sub ScrollOver(ByVal sender As Object, ByVal e As MouseEventArgs) Handles MyBase.MouseMove
         If Not _scrollVisible Then Exit Sub
         ' While the thumb is held, movement drives the drag instead of hover effects.
         If ThumbPress Then
