@@ -421,19 +421,17 @@ Public Class MCListBox
     Private Function GetThumbHeight() As Integer
         Try
             Dim lItems As Integer = Math.Round(Height / ItemHeight)
-            Dim lMin As Integer
-            Dim lMax As Integer
-            Dim lVal As Integer
+            Dim lBottom As Integer
+            Dim lTop As Integer
             ' Side effect: this also resets _SMax to the highest first-visible index, so the
             ' thumb height and the scroll range are always derived together.
             _SMax = _items.Count - lItems
-            lMin = sProps.DArrow.Y1
-            lMax = sProps.UArrow.Y2
+            lBottom = sProps.DArrow.Y1
+            lTop = sProps.UArrow.Y2
             ' Thumb height is the visible share of the list times the track length. For
             ' example, 10 visible rows of 40 items on a 120-pixel track gives 30. The caller
             ' raises anything under 8 to 8.
-            lVal = ((lItems / _items.Count) * (lMin - lMax))
-            Return lVal
+            Return (lItems / _items.Count) * (lBottom - lTop)
         Catch ex As Exception
             MsgBox(ex.Message & vbNewLine & ex.TargetSite.Name)
         End Try
