@@ -1365,7 +1365,7 @@ Public Class MCListBox
             System.Threading.Thread.Sleep(delay)
         End While
     End Sub
-    Private Sub ScrollItems(ByVal scrollSpeed As Integer, ByVal direction As Integer)
+    Private Sub ScrollItems(ByVal delay As Integer, ByVal direction As Integer)
         Dim bmp As Bitmap
         Dim gScreen As Graphics = CreateGraphics()
         Dim lHeight As Integer
@@ -1373,7 +1373,7 @@ Public Class MCListBox
         If direction = 1 Then
             ' minDispItem has already moved down by one, so the range starts at the old top
             ' row. The source window then slides from 0 to one item height, one pixel per
-            ' step. With an item height of 16 and a speed of 20 that is 16 frames, about 320
+            ' step. With an item height of 16 and a delay of 20 that is 16 frames, about 320
             ' ms.
             bmp = DrawRange(minDispItem - 1, MaxDispItem())
             curItemTop = 0
@@ -1390,13 +1390,13 @@ Public Class MCListBox
             toTop = 0
         End If
         Dim gBuffer As Graphics
-        If scrollSpeed <> 0 Then
+        If delay <> 0 Then
             While curItemTop <> toTop
                 curItemTop += direction
                 gScreen.DrawImage(bmp, _BorderWidth, _BorderWidth, New Rectangle(0, curItemTop, bmp.Width, bmp.Height - lHeight), GraphicsUnit.Pixel)
                 gBuffer = Graphics.FromImage(drawnItems)
                 gBuffer.DrawImage(bmp, 0, 0, New Rectangle(0, curItemTop, bmp.Width, bmp.Height - lHeight), GraphicsUnit.Pixel)
-                If scrollSpeed > 0 Then System.Threading.Thread.Sleep(scrollSpeed)
+                If delay > 0 Then System.Threading.Thread.Sleep(delay)
             End While
         Else
             curItemTop = toTop
